@@ -174,7 +174,7 @@ Module SPRCommon
             If en Is Nothing OrElse en.Length = 0 Then
                 Return String.Empty
             End If
-            Dim idc As New IvyEn()
+            Dim idc As New IvyEN.IvyEncrypt.IvyEn()
             idc.PasswordKey = mModLevel.ToString
             DecryptPwd = Trim(idc.Text2Decrypt(en.ToString))
             If Not idc Is Nothing Then
@@ -194,7 +194,7 @@ Module SPRCommon
     ''' </summary>
     Friend Function EncryptPwd(ByVal plain As String) As String
         Try
-            Dim idc As New IvyEn()
+            Dim idc As New IvyEN.IvyEncrypt.IvyEn()
             idc.PasswordKey = mModLevel.ToString
             EncryptPwd = Trim(idc.Text2Encrypt(plain.ToString, 0))
             If Not idc Is Nothing Then

@@ -200,7 +200,9 @@ Public Class frmMDI
                sbp = sbdevent.Panel
                b = New System.Drawing.SolidBrush(c)
                sf = New System.Drawing.StringFormat
-               sbdevent.Panel.Alignment = HorizontalAlignment.Center
+               ' Setting a panel property repaints the status bar at once, so each is set only
+               ' when it differs.
+               If sbdevent.Panel.Alignment <> HorizontalAlignment.Center Then sbdevent.Panel.Alignment = HorizontalAlignment.Center
 
                ' The rectangle is moved down by offset but keeps the full panel height.
                rec = New System.Drawing.RectangleF( _
@@ -214,7 +216,7 @@ Public Class frmMDI
 
                ' The panel's border and alignment are changed from inside the draw handler, so
                ' they take effect for later redraws.
-               sbp.BorderStyle = StatusBarPanelBorderStyle.None
+               If sbp.BorderStyle <> StatusBarPanelBorderStyle.None Then sbp.BorderStyle = StatusBarPanelBorderStyle.None
 
                gr.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
                gr.DrawRectangle(p, sbdevent.Bounds)
@@ -226,10 +228,8 @@ Public Class frmMDI
                'BRush
                sbdevent.Graphics.DrawString("Developed by John Sample 2005", StatusBar1.Font, System.Drawing.Brushes.DimGray, rec)
 
-               If Not gr Is Nothing Then
-                   gr.Dispose()
-                   gr = Nothing
-               End If
+               ' The Graphics is the framework's, lent to this handler: it is not disposed here.
+               gr = Nothing
                If Not p Is Nothing Then
                    p.Dispose()
                    p = Nothing
