@@ -254,7 +254,8 @@ Public Class GraphControl1
 
             Loop
         Catch ex As Exception
-            If Err.Number <> 0 Then
+            ' Mono aborts this background thread when the program ends: no error to report.
+            If Err.Number <> 0 AndAlso Not TypeOf ex Is ThreadAbortException Then
                 ErrHandler(Err.Number, Err.Description, MethodBase.GetCurrentMethod.Name.ToString)
             End If
         End Try
