@@ -529,6 +529,7 @@ Public Class IvyEn
         End Get
         Set(ByVal value As String)
             mPathToKeyFile = value
+            mUseKeyFile = Len(value) > 0
         End Set
     End Property
 
