@@ -4,6 +4,7 @@ Partial Class GraphControl1
     'UserControl overrides dispose to clean up the component list.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
+            CloseOut()
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
@@ -49,6 +50,7 @@ Partial Class GraphControl1
         '
         'tmrGarbageCollector
         '
+        Me.tmrGarbageCollector.Enabled = True
         Me.tmrGarbageCollector.Interval = 45000
         '
         'GraphControl1
