@@ -17,19 +17,20 @@ Public Class MonitorTests
     End Function
 
     ''' <summary>
-    ''' The pulse of a poll while both cores are kept busy, Stop and Start around it.
+    ''' The pulse of a poll while every core is kept busy, Stop and Start around it.
     ''' </summary>
     Private Shared Function BusyPulse(ByVal monitor As frmMain) As Single
-        Dim busy As Boolean = True
-        Dim burners = Enumerable.Range(0, Environment.ProcessorCount).Select(Function(i) New Thread(Sub()
-                                                                                                    While busy
-                                                                                                    End While
-                                                                                                End Sub)).ToArray()
-        Array.ForEach(burners, Sub(t) t.Start())
+        Dim until As DateTime = DateTime.Now.AddMilliseconds(1500)
+        Dim burn As ThreadStart = Sub()
+                                      While DateTime.Now < until
+                                      End While
+                                  End Sub
+        For core As Integer = 1 To Environment.ProcessorCount
+            Call New Thread(burn).Start()
+        Next
         monitor.btnStop.PerformClick()
         monitor.btnStart.PerformClick()
         Ui.Pump(1500)
-        busy = False
         Return monitor.GraphControl11.GraphPoint
     End Function
 
@@ -64,6 +65,7 @@ Public Class MonitorTests
     End Sub
 
     Private Shared Sub ErrCodeReset()
+        ' 17 only sets ErrCode, with no box and no log.
         SPRCommon.ErrHandler(17, "", "")
     End Sub
 
