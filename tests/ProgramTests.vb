@@ -20,13 +20,20 @@ Public Class ProgramTests
                End Sub)
     End Sub
 
+    Private Shared Function HintOpen(ByVal frm As frmMDI) As Boolean
+        Dim hint As Object = GetType(frmMDI).GetField("TT1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+        Return GetType(CBalloonToolTip).GetField("mToolTip", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(hint) IsNot Nothing
+    End Function
+
     <Fact>
-    Public Sub NewMonitorOpensInsideTheMainWindow()
+    Public Sub NewMonitorOpensInsideTheMainWindowAndClosesTheHint()
         Ui.Run(Sub()
                    Dim frm As New frmMDI()
                    frm.Show()
+                   Assert.True(HintOpen(frm))
                    frm.mnuNew.PerformClick()
                    Assert.IsType(Of frmMain)(Assert.Single(frm.MdiChildren))
+                   Assert.False(HintOpen(frm))
                    frm.Close()
                End Sub)
     End Sub
