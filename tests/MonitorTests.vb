@@ -106,23 +106,24 @@ Public Class MonitorTests
                End Sub)
     End Sub
 
+    ''' <summary>
+    ''' What the winmm stand-in prints while a monitor polls for 2.5 s under the given threshold.
+    ''' </summary>
+    Private Shared Function AlertOutput(ByVal threshold As String) As String
+        Dim printed As String = String.Empty
+        WithSettings(threshold, Sub() printed = Ui.NativeOutput(Sub() Ui.Run(Sub()
+                                                                                 Dim monitor As frmMain = NewMonitor("secret")
+                                                                                 monitor.btnStart.PerformClick()
+                                                                                 Ui.Pump(2500)
+                                                                                 monitor.Close()
+                                                                             End Sub)))
+        Return printed
+    End Function
+
     <Fact>
     Public Sub AlertPlaysAtTheThresholdAndNotBelow()
-        Dim printed As String = String.Empty
-        WithSettings("0", Sub() printed = Ui.NativeOutput(Sub() Ui.Run(Sub()
-                                                                          Dim monitor As frmMain = NewMonitor("secret")
-                                                                          monitor.btnStart.PerformClick()
-                                                                          Ui.Pump(2500)
-                                                                          monitor.Close()
-                                                                      End Sub)))
-        Assert.Contains("PlaySound alert.wav", printed)
-        WithSettings("101", Sub() printed = Ui.NativeOutput(Sub() Ui.Run(Sub()
-                                                                            Dim monitor As frmMain = NewMonitor("secret")
-                                                                            monitor.btnStart.PerformClick()
-                                                                            Ui.Pump(2500)
-                                                                            monitor.Close()
-                                                                        End Sub)))
-        Assert.DoesNotContain("PlaySound", printed)
+        Assert.Contains("PlaySound alert.wav", AlertOutput("0"))
+        Assert.DoesNotContain("PlaySound", AlertOutput("101"))
     End Sub
 
 End Class
