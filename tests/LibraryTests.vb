@@ -69,6 +69,13 @@ Public Class IvyEnTests
         ivy.PasswordKey = "pass phrase"
         Assert.Equal("DB1~Unchecked~admin~x~", ivy.Text2Decrypt(secret))
         Assert.Equal("0", ivy.ErrorCode)
+        ivy.PasswordKey = "pass phrase"
+        Assert.Null(ivy.Text2Decrypt(Convert.ToBase64String(Convert.FromBase64String(secret), 0, 16)))
+        Assert.NotEqual("0", ivy.ErrorCode)
+        ivy.PasswordKey = "pass phrase"
+        secret = ivy.Text2Encrypt("Zürich~Unchecked~José~x~")
+        ivy.PasswordKey = "pass phrase"
+        Assert.Equal("Zürich~Unchecked~José~x~", ivy.Text2Decrypt(secret))
     End Sub
 
     <Fact>
@@ -79,6 +86,9 @@ Public Class IvyEnTests
         ivy.PathToKeyFile = keyFile
         Dim secret As String = ivy.Text2Encrypt("hello")
         Assert.NotNull(secret)
+        Assert.Equal("hello", ivy.Text2Decrypt(secret))
+        File.WriteAllText(keyFile, New String("k"c, 4000))
+        secret = ivy.Text2Encrypt("hello")
         Assert.Equal("hello", ivy.Text2Decrypt(secret))
         ivy.PathToKeyFile = ""
         Assert.Null(ivy.Text2Encrypt("hello"))

@@ -32,7 +32,7 @@ Public Class IvyEn
 
         Dim avgValue As Double = 0
         Dim FixLen As Integer = 0
-        Dim result As Long
+        Dim result As Decimal ' for a long key file the product passes the Int64 range
 
         Dim token As String = String.Empty
 
@@ -51,14 +51,14 @@ Public Class IvyEn
                 avgValue += CDbl(pw(pos)) 'Adds the ASCII value of each Char
             Next
 
-            avgValue = Convert.ToDouble(Math.Round(CInt(Math.Ceiling(32 * avgValue)), 0))
+            avgValue = Convert.ToDouble(Math.Round(CLng(Math.Ceiling(32 * avgValue)), 0))
 
             'Here's where the fun starts!
             For pos = 0 To pw.Count - 1
                 avgValue += CInt(pw(pos)) * CInt(Math.Ceiling(str.Length * 3))
             Next
 
-            result = Math.BigMul(CInt(avgValue), Integer.MaxValue)
+            result = CDec(avgValue) * Integer.MaxValue
             Dim rev As String = ReverseText(result.ToString).ToString() 'Get to IGP result
             Dim tmpString2Return As String = result.ToString
 
@@ -264,7 +264,7 @@ Public Class IvyEn
                 result = EncryptString(result.ToString, key.ToString)
             End If
 
-            Array.Clear(bin, 0, 0)
+            Array.Clear(bin, 0, bin.Length)
             bin = Nothing
             HolderKey = String.Empty
 
@@ -299,7 +299,7 @@ Public Class IvyEn
 
             sText = StripNullCharacters(sText).ToString
 
-            inputBytes = System.Text.Encoding.ASCII.GetBytes(sText.ToCharArray)
+            inputBytes = System.Text.Encoding.UTF8.GetBytes(sText.ToCharArray)
 
             lenHGP = HGP.Length
             sText = String.Empty
@@ -424,13 +424,16 @@ Public Class IvyEn
                 ms.Close()
                 cs.Close()
 
-            Catch ex As Exception
+            Catch ex As NotSupportedException
+                ' Read has already transformed the final block, so FlushFinalBlock on this read-mode
+                ' stream throws this. A wrong key or corrupt data throws another exception, which
+                ' the outer Catch reports.
             End Try
 
 
             AddCrap = String.Empty
             AddCrap = Nothing
-            DecryptString = StripNullCharacters(System.Text.Encoding.ASCII.GetString(outputBytes))
+            DecryptString = StripNullCharacters(System.Text.Encoding.UTF8.GetString(outputBytes))
 
         Catch ex As Exception
             If mWriteErrorsToApplicationEventLog Then
