@@ -126,6 +126,27 @@ Public Class ProgramTests
         File.Delete(log)
     End Sub
 
+    ''' <summary>
+    ''' With the log file locked, a logged error shows one box for the failed write, which is not
+    ''' logged again. The graph control's ErrHandler logs to gcerrlog.txt.
+    ''' </summary>
+    <Fact>
+    Public Sub ALockedLogShowsOneBoxInsteadOfLoggingForever()
+        Dim control As MethodInfo = GetType(GraphixControl.GraphControl1).Assembly.GetType("GraphixControl.common").GetMethod("ErrHandler")
+        ShowsOneBoxWithLocked("gcerrlog.txt", Sub() control.Invoke(Nothing, New Object() {91, "Object variable not set", "TestRoutine"}))
+    End Sub
+
+    Private Shared Sub ShowsOneBoxWithLocked(ByVal log As String, ByVal logAnError As Action)
+        Using New FileStream(Path.Combine(Ui.AppPath, log), FileMode.Append, FileAccess.Write, FileShare.None)
+            Ui.Run(Sub()
+                       Using answers As New ModalAnswer()
+                           logAnError()
+                           Assert.Equal("Error in:WriteToErrorLog", Assert.Single(answers.Seen).Split("|"c)(0))
+                       End Using
+                   End Sub)
+        End Using
+    End Sub
+
     Friend Shared Function ErrCode() As Integer
         Return CInt(GetType(SPRCommon).GetField("ErrCode", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
     End Function

@@ -196,6 +196,9 @@ Public Class GraphControl1
 
                 grfx.DrawLine(gpen, Me.mPosition, 1, Me.mPosition, Me.Height - 1)
             End If
+            gpen.Dispose()
+            mLinePen.Dispose()
+            mStringFormat.Dispose()
 
             
            
@@ -225,7 +228,7 @@ Public Class GraphControl1
             GphKillSwitch -= 1
             If GphKillSwitch = 0 Then
                 tmrClose.Enabled = False
-                Me.Finalize()
+                Me.Dispose()
             End If
         Catch ex As Exception
             If Err.Number <> 0 Then
@@ -310,6 +313,7 @@ Public Class GraphControl1
             Dim MyGphx As Graphics = Graphics.FromImage(MyBMP)
             MyGphx.ScaleTransform(1, -101.0F / Me.picGraph.Height)
             MyGphx.TranslateTransform(0, -101)
+            MyGphx.Dispose()
             Me.picGraph.Image = MyBMP
         Catch ex As Exception
             If Err.Number <> 0 Then

@@ -85,7 +85,7 @@ Module common
                 ErrMsg = ErrMsg & "Routine:" & fromWhere
                 MsgBox(ErrMsg, vbOKOnly + vbExclamation, "Error in:" & fromWhere)
         End Select
-        WriteToErrorLog(ErrMsg)
+        If fromWhere <> "WriteToErrorLog" Then WriteToErrorLog(ErrMsg) 'A failed log write is shown, not logged again.
     End Sub
     Private Sub WriteToErrorLog(ByVal str As String) 'Subroutine writes all app errors to a text file.
         Try
