@@ -128,11 +128,12 @@ Public Class ProgramTests
 
     ''' <summary>
     ''' With the log file locked, a logged error shows one box for the failed write, which is not
-    ''' logged again. The graph control's ErrHandler logs to gcerrlog.txt.
+    ''' logged again: the program's ErrHandler, and the graph control's with its gcerrlog.txt.
     ''' </summary>
     <Fact>
     Public Sub ALockedLogShowsOneBoxInsteadOfLoggingForever()
         Dim control As MethodInfo = GetType(GraphixControl.GraphControl1).Assembly.GetType("GraphixControl.common").GetMethod("ErrHandler")
+        ShowsOneBoxWithLocked("gcerr.txt", Sub() SPRCommon.ErrHandler(91, "Object variable not set", "TestRoutine"))
         ShowsOneBoxWithLocked("gcerrlog.txt", Sub() control.Invoke(Nothing, New Object() {91, "Object variable not set", "TestRoutine"}))
     End Sub
 

@@ -47,14 +47,14 @@ Module SPRCommon
                         Func = GetProcAddress(Dll, "IsThemeActive")
                         If Not Func.Equals(IntPtr.Zero) Then
                             If IsThemeActive() Then
-                                Return IsAppThemed()
+                                XPThemesEnabled = IsAppThemed()
                             End If
                         End If
                     End If
                     FreeLibrary(Dll)
                 End If
             End If
-            Return False
+            Return XPThemesEnabled
         Catch ex As Exception
             If Err.Number Then
                 Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString & ":Duration")
@@ -122,7 +122,7 @@ Module SPRCommon
                     If xDays = 1 Then
                         s1 = " day "
                     Else
-                        s1 = " day, "
+                        s1 = " days "
                     End If
                     If xHours = 1 Then
                         s2 = "hr "
@@ -211,7 +211,7 @@ Module SPRCommon
     ''' <summary>
     ''' Maps an error number to a message. Some numbers show a box and log, 91 and 9 only log, 1300
     ''' does nothing, and 17, 18456, 18452 and 60210 only set ErrCode. Nothing is logged when s
-    ''' stays empty.
+    ''' stays empty, or when the error comes from WriteToErrorLog itself.
     ''' </summary>
     Friend Sub ErrHandler(ByVal errornum As Integer, ByVal errString As String, ByVal fromWhere As String)
         If errornum = 0 Then
@@ -285,7 +285,7 @@ Module SPRCommon
                 MsgBox(s, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle), "Error in:" & fromWhere)
         End Select
 
-        Call WriteToErrorLog(s)
+        If fromWhere <> "WriteToErrorLog" Then Call WriteToErrorLog(s) ' a failed log write is shown, not logged again
 
     End Sub
 
@@ -311,7 +311,7 @@ Module SPRCommon
                 s = Nothing
                 fs = Nothing
             End If
-        Catch ex As System.IO.IOException
+        Catch ex As Exception
             If Err.Number Then
                 Call ErrHandler(Err.Number, ex.ToString, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
             End If

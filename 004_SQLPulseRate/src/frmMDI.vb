@@ -139,7 +139,6 @@ Public Class frmMDI
            Try
                '	--- version increment goes here for display purposes not used for setups/deploy
                Me.Text = SPRCommon.appname.ToString + " " + SPRCommon.mVersion
-               AddHandler m_BalloonTimer.Tick, AddressOf m_BalloonTimer_Tick
                Call TooltipStart(16, 16)
                '	Set the interval to a value in milliseconds that the balloon tool tip will be visible - 8 seconds
                m_BalloonTimer.Interval = 8000
@@ -281,6 +280,8 @@ Public Class frmMDI
                    ' FileName is copied out before the dialog is disposed.
                    oSaveFileDialog.Dispose()
                    mProfile.SaveProfile(Me, sProfileName)
+               Else
+                   oSaveFileDialog.Dispose()
                End If
            Catch ex As Exception
                If Err.Number Then
@@ -339,8 +340,11 @@ Public Class frmMDI
                        End Try
                    End While
                    If oOpenFileDialog IsNot Nothing Then
+                       oOpenFileDialog.Dispose()
                        oOpenFileDialog = Nothing
                    End If
+               Else
+                   oOpenFileDialog.Dispose()
                End If
            Catch ex As Exception
                If Err.Number Then

@@ -83,6 +83,10 @@ Module mProfile
             Dim iChildForm As Form
             For Each iChildForm In xParentForm.MdiChildren
                 connInfo = String.Empty
+                server = String.Empty
+                usent = String.Empty
+                login = String.Empty
+                pwd = String.Empty
                 ' Only the children of each form's first control are searched for tagged controls.
                 For Each ct In iChildForm.Controls(0).Controls
                     ' Is compares references, so a tag matches only when it is the same string
