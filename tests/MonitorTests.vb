@@ -122,7 +122,7 @@ Public Class MonitorTests
 
     <Fact>
     Public Sub AlertPlaysAtTheThresholdAndNotBelow()
-        Assert.Contains("PlaySound alert.wav", AlertOutput("0"))
+        Assert.Contains("-byte WAVE from memory", AlertOutput("0"))
         Assert.DoesNotContain("PlaySound", AlertOutput("101"))
     End Sub
 

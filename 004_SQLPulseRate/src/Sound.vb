@@ -6,8 +6,12 @@ Class Sound
     Inherits Object
 
     <DllImport("winmm.dll"), System.Security.SuppressUnmanagedCodeSecurity()> _
-    Private Shared Function PlaySound(ByVal pszSound As String, ByVal hmod As Integer, ByVal falgs As Integer) As Integer
+    Private Shared Function PlaySound(ByVal pszSound As IntPtr, ByVal hmod As Integer, ByVal falgs As Integer) As Integer
     End Function
+
+    ' PlaySound plays asynchronously from memory, after the call returns, so the last sound stays
+    ' pinned until the next one has replaced it.
+    Private Shared mSound As GCHandle
 
     ''' <summary>
     ''' Looks up the embedded resource "SQLPulseRate." plus wav, e.g. "SQLPulseRate.alert.wav".
@@ -23,7 +27,11 @@ Class Sound
             ' A VB array bound is the upper index, so this holds Length + 1 bytes.
             Dim b As Byte() = New Byte(CType(s.Length, Integer)) {}
             s.Read(b, 0, CType(s.Length, Integer))
-            Sound.PlaySound(wav, 0, &H22001)
+            s.Close()
+            Dim played As GCHandle = mSound
+            mSound = GCHandle.Alloc(b, GCHandleType.Pinned)
+            Sound.PlaySound(mSound.AddrOfPinnedObject, 0, &H2005) ' SND_MEMORY Or SND_NOWAIT Or SND_ASYNC
+            If played.IsAllocated Then played.Free()
         Catch ex As Exception
             If Err.Number Then
                 Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
