@@ -20,6 +20,7 @@ Public Class CfgReaderTests
         cfg.UseWinAuth = False
         cfg.GraphLineColor = "Lime"
         cfg.WriteConfigFile()
+        Assert.Equal("db1", cfg.GetConfigInfo("Prod", "svr", "none"))
         Dim reread As New CfgReader(file)
         Assert.Equal("db1", reread.GetConfigInfo("Prod", "svr", "none"))
         Assert.Equal("secret", reread.GetConfigInfo("Prod", "pwd", "none"))
@@ -45,14 +46,30 @@ Public Class CfgReaderTests
     End Sub
 
     ''' <summary>
-    ''' The default answers a missing key of a loaded file; with no file loaded the answer is "".
+    ''' The default answers a missing key, a section name that is no valid XPath, and a file that
+    ''' is missing or malformed.
     ''' </summary>
     <Fact>
-    Public Sub GetConfigInfoDefaultOnlyWhenAFileIsLoaded()
+    Public Sub GetConfigInfoFallsBackToTheDefault()
         Dim file As String = NewSettingsFile()
         Assert.Equal("old", New CfgReader(file).GetConfigInfo("Prod", "svr", "none"))
         Assert.Equal("none", New CfgReader(file).GetConfigInfo("Prod", "uid", "none"))
-        Assert.Equal("", New CfgReader(file & ".missing").GetConfigInfo("Prod", "svr", "none"))
+        Assert.Equal("none", New CfgReader(file).GetConfigInfo("Prod[", "svr", "none"))
+        Assert.Equal("none", New CfgReader(file & ".missing").GetConfigInfo("Prod", "svr", "none"))
+        IO.File.WriteAllText(file, "<configuration><Prod>")
+        Assert.Equal("none", New CfgReader(file).GetConfigInfo("Prod", "svr", "none"))
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub TheFirstWriteCreatesAMissingFile()
+        Dim file As String = NewSettingsFile()
+        IO.File.Delete(file)
+        Dim cfg As New CfgReader(file)
+        cfg.ConfigFileName = "Prod"
+        cfg.SQLServer = "db1"
+        cfg.WriteConfigFile()
+        Assert.Equal("db1", New CfgReader(file).GetConfigInfo("Prod", "svr", "none"))
         IO.File.Delete(file)
     End Sub
 

@@ -38,6 +38,7 @@ Public Class CfgReader
 
         Finally
 
+            objEventLog.Dispose()
             objEventLog = Nothing
 
         End Try
@@ -59,9 +60,13 @@ Public Class CfgReader
             Try
                 Doc.Load(aFileName)
                 ' The path and doesExist are set only after Load succeeds. If it fails,
-                ' GetConfigInfo returns empty strings and saves fail into the Catch.
+                ' GetConfigInfo returns the defaults.
                 Me.mPathConfigFile = aFileName.ToString
                 doesExist = True
+            Catch ex As System.IO.FileNotFoundException
+                ' A missing file starts as an empty configuration, which the first write creates.
+                Doc.LoadXml("<configuration/>")
+                Me.mPathConfigFile = aFileName.ToString
             Catch ex As Exception
                 Me.WriteToEventLog(ex.ToString)
             End Try
@@ -111,7 +116,7 @@ Public Class CfgReader
                     Return True
                 Else
                     xNode1.RemoveAll()
-                    xNode2 = Doc.DocumentElement.SelectSingleNode("configuration")
+                    xNode2 = Doc.DocumentElement.SelectSingleNode("/configuration")
                     xNode2.RemoveChild(xNode1)
                 End If
             Else
@@ -172,6 +177,7 @@ Public Class CfgReader
             ' where there was nothing to remove, leave the file untouched. Save uses the path
             ' recorded by the constructor, and any failure is logged by the Catch.
             Doc.Save(Me.mPathConfigFile)
+            Return True
         Catch ex As Exception
             Me.WriteToEventLog(System.Reflection.MethodBase.GetCurrentMethod.Name.ToString & ex.ToString, "XMKCfgReader", EventLogEntryType.Error, "Application")
         End Try
@@ -192,6 +198,9 @@ Public Class CfgReader
             WriteConfigInfo(mConfigName, "glines", mGridlinescolor, mPathConfigFile.ToString)
             WriteConfigInfo(mConfigName, "line", mGraphlinecolor, mPathConfigFile.ToString)
             WriteConfigInfo(mConfigName, "threshold", mThresholdValue, mPathConfigFile.ToString)
+            ' The writes above went through instances of their own: this one reads the saved file.
+            Doc.Load(mPathConfigFile)
+            doesExist = True
         Catch ex As Exception
             Me.WriteToEventLog(System.Reflection.MethodBase.GetCurrentMethod.Name.ToString & ex.ToString, "XMKCfgReader", EventLogEntryType.Error, "Application")
         End Try
@@ -404,10 +413,10 @@ Public Class CfgReader
                                    ByVal aKey As String, _
                                    ByVal aDefaultValue As String) As String
         Try
-            ' These early exits return an empty string, not aDefaultValue. The default is used
-            ' only when the file is loaded but the key node is missing.
+            ' With no file loaded the default answers. An empty section or key returns an empty
+            ' string.
             If Me.doesExist = False Then
-                Return String.Empty
+                Return aDefaultValue
             End If
             If aSection.Length = 0 Then
                 Return String.Empty
@@ -415,11 +424,12 @@ Public Class CfgReader
             If aKey.Length = 0 Then
                 Return String.Empty
             End If
-            ' If getKeyValue returns Nothing, ToString throws and the Catch logs it. The caller
-            ' then receives Nothing.
+            ' A failed lookup, such as a section name that is no valid XPath, is logged and
+            ' answered with the default.
             Return getKeyValue(aSection, aKey, aDefaultValue).ToString
         Catch ex As Exception
             Me.WriteToEventLog(System.Reflection.MethodBase.GetCurrentMethod.Name.ToString & ex.ToString, "XMKCfgReader", EventLogEntryType.Error, "Application")
+            Return aDefaultValue
         End Try
     End Function
     ''' <summary>
@@ -438,6 +448,7 @@ Public Class CfgReader
             End If
         Catch ex As Exception
             Me.WriteToEventLog(System.Reflection.MethodBase.GetCurrentMethod.Name.ToString & ex.ToString, "XMKCfgReader", EventLogEntryType.Error, "Application")
+            Return aDefaultValue
         End Try
     End Function
 
