@@ -30,9 +30,13 @@ Public Class CfgReaderTests
         IO.File.Delete(file)
     End Sub
 
+    ''' <summary>
+    ''' From a missing file, which the first write creates.
+    ''' </summary>
     <Fact>
     Public Sub EmptyValueRemovesItsKey()
         Dim file As String = NewSettingsFile()
+        IO.File.Delete(file)
         Dim cfg As New CfgReader(file)
         cfg.ConfigFileName = "Prod"
         cfg.SQLServer = "db1"
@@ -58,18 +62,6 @@ Public Class CfgReaderTests
         Assert.Equal("none", New CfgReader(file & ".missing").GetConfigInfo("Prod", "svr", "none"))
         IO.File.WriteAllText(file, "<configuration><Prod>")
         Assert.Equal("none", New CfgReader(file).GetConfigInfo("Prod", "svr", "none"))
-        IO.File.Delete(file)
-    End Sub
-
-    <Fact>
-    Public Sub TheFirstWriteCreatesAMissingFile()
-        Dim file As String = NewSettingsFile()
-        IO.File.Delete(file)
-        Dim cfg As New CfgReader(file)
-        cfg.ConfigFileName = "Prod"
-        cfg.SQLServer = "db1"
-        cfg.WriteConfigFile()
-        Assert.Equal("db1", New CfgReader(file).GetConfigInfo("Prod", "svr", "none"))
         IO.File.Delete(file)
     End Sub
 
