@@ -59,8 +59,8 @@ Public Class CfgReader
             End If
             Try
                 Doc.Load(aFileName)
-                ' The path and doesExist are set only after Load succeeds. If it fails,
-                ' GetConfigInfo returns the defaults.
+                ' doesExist is set only after Load succeeds, and the path too but for a missing
+                ' file. Until then GetConfigInfo returns the defaults.
                 Me.mPathConfigFile = aFileName.ToString
                 doesExist = True
             Catch ex As System.IO.FileNotFoundException
