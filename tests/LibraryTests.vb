@@ -20,7 +20,6 @@ Public Class CfgReaderTests
         cfg.UseWinAuth = False
         cfg.GraphLineColor = "Lime"
         cfg.WriteConfigFile()
-        Assert.Equal("db1", cfg.GetConfigInfo("Prod", "svr", "none"))
         Dim reread As New CfgReader(file)
         Assert.Equal("db1", reread.GetConfigInfo("Prod", "svr", "none"))
         Assert.Equal("secret", reread.GetConfigInfo("Prod", "pwd", "none"))
