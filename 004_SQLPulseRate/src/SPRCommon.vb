@@ -57,7 +57,7 @@ Module SPRCommon
             Return XPThemesEnabled
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString & ":Duration")
+                Call ErrHandler(Err.Number, Err.Description, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString & ":Duration")
             End If
         End Try
     End Function
@@ -158,7 +158,7 @@ Module SPRCommon
 
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString & ":Duration")
+                Call ErrHandler(Err.Number, Err.Description, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString & ":Duration")
             End If
         End Try
 
@@ -183,7 +183,7 @@ Module SPRCommon
             End If
         Catch ex As System.ApplicationException
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Function
@@ -203,7 +203,7 @@ Module SPRCommon
             End If
         Catch ex As System.ApplicationException
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Function
@@ -235,10 +235,10 @@ Module SPRCommon
             Case 7743
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
-                MsgBox(s, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle), "Error in:" & fromWhere)
+                MsgBox(s, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Error in:" & fromWhere)
             Case -2147200239
                 MsgBox("Unable to scan your network for SQL Servers. You will need to manually " & _
-                "add any SQL Servers you wish to use.", CType(MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, MsgBoxStyle), "Network Scan Error")
+                "add any SQL Servers you wish to use.", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Network Scan Error")
                 s = "ErrNum:" & CStr(errornum) & vbCrLf & "Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
                 ' ErrCode is set to 457 here, not to the error number.
@@ -249,22 +249,22 @@ Module SPRCommon
             Case 5
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
-                MsgBox(s, CType(MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, MsgBoxStyle), "Error in:" & fromWhere)
+                MsgBox(s, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error in:" & fromWhere)
             Case 3743
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & errString & vbCrLf & _
                 "Lost Connection to SQL Server" & vbCrLf & "Routine:" & fromWhere & vbCrLf
-                MsgBox(s, CType(MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, MsgBoxStyle), "Connection Error!")
+                MsgBox(s, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Connection Error!")
             Case 11
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & errString & vbCrLf & _
                 "Lost Connection to SQL Server" & vbCrLf & "Routine:" & fromWhere & vbCrLf
-                MsgBox(s, CType(MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, MsgBoxStyle), "Connection Error!")
+                MsgBox(s, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Connection Error!")
             Case 9
                 s = "ErrNum:" & CStr(errornum) & vbCrLf & "Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
             Case 1961
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & "Unable to Connect to SQL Server" & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
-                MsgBox(s, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle), "Error in:" & fromWhere)
+                MsgBox(s, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Error in:" & fromWhere)
             Case 17
                 ErrCode = 17
             Case 18456 'Login failed for user.
@@ -282,7 +282,7 @@ Module SPRCommon
             Case Else
                 s = "ErrNum:" & CStr(errornum) & vbCrLf & "Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere
-                MsgBox(s, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle), "Error in:" & fromWhere)
+                MsgBox(s, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Error in:" & fromWhere)
         End Select
 
         If fromWhere <> "WriteToErrorLog" Then Call WriteToErrorLog(s) ' a failed log write is shown, not logged again
@@ -313,7 +313,7 @@ Module SPRCommon
             End If
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Sub

@@ -34,7 +34,7 @@ Class Sound
             If played.IsAllocated Then played.Free()
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, Err.Description, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
 

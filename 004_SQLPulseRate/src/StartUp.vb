@@ -14,7 +14,7 @@ Module StartUp
             System.Windows.Forms.Application.Run(New frmMDI())
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Sub

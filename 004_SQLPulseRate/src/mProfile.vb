@@ -24,7 +24,7 @@ Module mProfile
             sw = Nothing
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString(), CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Sub
@@ -58,7 +58,7 @@ Module mProfile
         Catch ex As Exception
             ' Error 91 is dropped here without a message or log entry.
             If Err.Number AndAlso Err.Number <> 91 Then
-                Call ErrHandler(Err.Number, Err.Description, CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, Err.Description, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Sub
@@ -118,7 +118,7 @@ Module mProfile
 
         Catch ex As Exception
             If Err.Number Then
-                Call ErrHandler(Err.Number, ex.ToString(), CType(System.Reflection.MethodBase.GetCurrentMethod(), System.Reflection.MemberInfo).Name.ToString)
+                Call ErrHandler(Err.Number, ex.ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
             End If
         End Try
     End Sub
