@@ -236,7 +236,7 @@ Module SPRCommon
                 s = "Error Number:" & CStr(errornum) & vbCrLf & "Error Description:" & errString & vbCrLf & _
                 "Routine:" & fromWhere & vbCrLf
                 MsgBox(s, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Error in:" & fromWhere)
-            Case -2147200239
+            Case &H80045311
                 MsgBox("Unable to scan your network for SQL Servers. You will need to manually " & _
                 "add any SQL Servers you wish to use.", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Network Scan Error")
                 s = "ErrNum:" & CStr(errornum) & vbCrLf & "Description:" & errString & vbCrLf & _
