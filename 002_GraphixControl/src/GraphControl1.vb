@@ -124,7 +124,7 @@ Public Class GraphControl1
             End If
         Catch ex As Exception
             tmrGarbageCollector.Enabled = False
-            ErrHandler(333, ex.ToString, MethodBase.GetCurrentMethod.Name.ToString.ToString)
+            ErrHandler(333, ex.ToString, MethodBase.GetCurrentMethod.Name.ToString)
         End Try
     End Sub
 
