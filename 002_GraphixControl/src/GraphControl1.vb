@@ -38,7 +38,7 @@ Public Class GraphControl1
 
     Private mover As Integer 'Subroutine variable for the writing of the graph - leave alone!
     Private mGrid As Integer = 12
-    Private Const intDivision As Integer = 2 'scroll step of the grid per point
+    Private Const intDivision As Integer = 2 'scroll step of the graph and its grid per point, in pixels
     Dim values As New ArrayList()
     Dim MoveList As New ArrayList()
     Dim vList As New ArrayList()
@@ -171,9 +171,9 @@ Public Class GraphControl1
             Next
             
             For x = 1 To Me.values.Count - 1
-                e.Graphics.DrawLine(Me.YPen, Me.Width - (2 * (Me.values.Count - x)), _
+                e.Graphics.DrawLine(Me.YPen, Me.Width - (intDivision * (Me.values.Count - x)), _
                 CInt((Me.Height * (Me.MaxValue - CInt(Me.values(x))) / (Me.MaxValue - Me.bottomVAlue))), _
-                Me.Width - (2 * (Me.values.Count - (x - 1))), _
+                Me.Width - (intDivision * (Me.values.Count - (x - 1))), _
                 CInt((Me.Height * (Me.MaxValue - CInt(Me.values(x - 1))) / (Me.MaxValue - Me.bottomVAlue))))
             Next
 
@@ -181,7 +181,7 @@ Public Class GraphControl1
                 Me.MoveList.Clear()
                 Me.MoveList.Add(1)
                 Me.mStartTime = Now
-                Me.mPosition = Me.picGraph.Width - (2 * (Me.MoveList.Count - 1))
+                Me.mPosition = Me.picGraph.Width - (intDivision * (Me.MoveList.Count - 1))
                 Me.mTimeStamp = Format(Now, "HH:mm:ss")
                 grfx.DrawString(Me.mTimeStamp.ToString, Me.Font, Brushes.LightGray, Me.mPosition, _
                         CInt(Me.picGraph.Height / 2))
@@ -189,7 +189,7 @@ Public Class GraphControl1
 
 
             Else
-                Me.mPosition = Me.picGraph.Width - (2 * (Me.MoveList.Count - 1))
+                Me.mPosition = Me.picGraph.Width - (intDivision * (Me.MoveList.Count - 1))
 
                 grfx.DrawString(Me.mTimeStamp.ToString, Me.Font, Brushes.LightGray, Me.mPosition, _
                         CInt(Me.picGraph.Height / 2))
@@ -241,7 +241,7 @@ Public Class GraphControl1
         Try
             Do Until flag
 
-                If mover >= mGrid - 2 Then
+                If mover >= mGrid - intDivision Then
                     mover = 0
 
                 Else
