@@ -6,7 +6,7 @@ Class Sound
     Inherits Object
 
     <DllImport("winmm.dll"), System.Security.SuppressUnmanagedCodeSecurity()> _
-    Private Shared Function PlaySound(ByVal pszSound As IntPtr, ByVal hmod As Integer, ByVal falgs As Integer) As Integer
+    Private Shared Function PlaySound(ByVal pszSound As IntPtr, ByVal hmod As Integer, ByVal flags As Integer) As Integer
     End Function
 
     ' PlaySound plays asynchronously from memory, after the call returns, so the last sound stays
